@@ -20,6 +20,9 @@ Module MTimeCheck
     Private Declare Function sEnviromentInitialize Lib "btm64si.dll" _
     (ByVal szProgramID As String, ByVal szTrialOnly As String, ByVal szTarget As String, ByVal szUseDay As String) As Boolean
 
+    Private Declare Function sReturnLicense Lib "btm64si.dll" _
+    (ByVal szProgramID As String) As Boolean
+
     ''' <summary>
     ''' Returns True only when both library checks pass. Value "02" ends as "Collection Kit"
     ''' after a pass and "Colection Kit" after any failure. "01" holds the time of the last
@@ -102,6 +105,27 @@ Module MTimeCheck
             End If
         End Try
     End Function
+    ''' <summary>
+    ''' 残期間表示: shows the library's countdown dialog, and a message when the library fails.
+    ''' </summary>
+    Public Sub Lkcheck()
+        Try
+            If sShowCountDownDialog(PROGRAM_ID, FLAG_TRIAL) Then Exit Sub
+        Catch
+        End Try
+        MsgBox("ライセンスの残期間を表示できませんでした。", vbExclamation + vbOKOnly, "ＣＡＤ便利ツール")
+    End Sub
+
+    ''' <summary>
+    ''' ライセンス返却: returns the licence through the library, and shows a message when it fails.
+    ''' </summary>
+    Public Sub Henkyaku()
+        Try
+            If sReturnLicense(PROGRAM_ID) Then Exit Sub
+        Catch
+        End Try
+        MsgBox("ライセンスを返却できませんでした。", vbExclamation + vbOKOnly, "ＣＡＤ便利ツール")
+    End Sub
     ''' <summary>
     ''' Counts whole days from midnight of the last shown day. Last shown at 23:59 and now 00:01
     ''' gives 1 day 2 min, so True. Shown at 08:00 and now 17:00 the same day gives 0 days, so

@@ -34,6 +34,12 @@ Module sw_Connection
 
     Public swActiveDoc As ModelDoc2
     Public I_UWSW As Integer '2段折り対応
+    Public swApplication As SldWorks
+    ''' <summary>
+    ''' 1 while the shared top menu is this add-in's to add, 0 when another tool already put
+    ''' "ライセンス返却" there.
+    ''' </summary>
+    Public g_AddinMenuSW As Integer
 
 
     Public Function Start(ByRef ModelObj As ModelDoc2, ByRef swSelMgr As SelectionMgr) As Boolean
