@@ -507,6 +507,9 @@ Public Class frmMainC
         If dataGridViewConfigPropertyData.RowCount = 0 Then
             Exit Sub
         End If
+        ' Mono also raises this while Rows.Add fills a row, cell by cell; only the check box of a
+        ' filled row counts.
+        If e.ColumnIndex <> 0 OrElse dataGridViewConfigPropertyData.Rows(e.RowIndex).Cells(1).Value Is Nothing Then Exit Sub
 
 
         'コンフィギュレーション名の選別
