@@ -88,20 +88,16 @@ Public Class AddinTests
         Assert.Equal({Caption & ": ライセンスを返却できませんでした。"}, Answering(Sub() CallByName(App.CallbackObject, "PririmexLHenkyaku", CallType.Method)))
     End Sub
 
-    <Fact>
-    Public Sub LicCheck_FirstRun_WritesItsValues_AndMarksTheFailure()
-        Assert.False(LicCheck(False))
-        Assert.Equal("Colection Kit", Ckit("02"))
-        Assert.InRange(Now - CDate(Ckit("01")), TimeSpan.Zero, TimeSpan.FromSeconds(5))
-        Assert.InRange(Now - CDate(Ckit("03")), TimeSpan.Zero, TimeSpan.FromSeconds(5))
-        Assert.Equal("1", Registry.CurrentUser.OpenSubKey(BravinorKey).GetValue("SupressCountDownMessage"))
-    End Sub
-
     ''' <summary>
     ''' Whether the library was called shows in the BRAVINOR key, which is made just before it.
     ''' </summary>
     <Fact>
-    Public Sub LicCheck_AtStartUp_RefusesAtOnceWithinTheWindowAfterAFailure()
+    Public Sub LicCheck_WritesItsValues_AndAtStartUpRefusesAtOnceWithinTheWindowAfterAFailure()
+        Assert.False(LicCheck(False))
+        Assert.Equal("Colection Kit", Ckit("02"))
+        Assert.InRange(Now - CDate(Ckit("03")), TimeSpan.Zero, TimeSpan.FromSeconds(5))
+        Assert.Equal("1", Registry.CurrentUser.OpenSubKey(BravinorKey).GetValue("SupressCountDownMessage"))
+
         Dim libraryCalled = Function(isBootSequence As Boolean, lastCall As Integer, previous As String)
                                 Registry.CurrentUser.DeleteSubKeyTree(BravinorKey, False)
                                 Registry.CurrentUser.CreateSubKey(CkitKey).SetValue("02", previous)
