@@ -48,7 +48,7 @@ Namespace SolidWorks.Interop.sldworks
             End If
             documents.Remove(doc)
             documents.Add(doc)
-            If doc.GetConfigurationByName(Configuration) IsNot Nothing Then doc.ActiveConfiguration = doc.GetConfigurationByName(Configuration)
+            doc.ActiveConfiguration = If(doc.GetConfigurationByName(Configuration), doc.ActiveConfiguration)
             Errors = 0
             Warnings = 0
             Return doc
