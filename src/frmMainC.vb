@@ -625,7 +625,7 @@ Public Class frmMainC
     ''' <history>
     ''' 2020.02.25 追記
     ''' </history>
-    Private Sub dataGridViewConfigData_CellValidated(sender As Object, e As DataGridViewCellEventArgs) Handles dataGridViewConfigData.CellValidated
+    Private Sub dataGridViewConfigData_CellValidated(sender As Object, e As DataGridViewCellEventArgs) Handles dataGridViewConfigData.CellValidated, dataGridViewConfigData.CellEndEdit
 
         ' Column 2 holds the output file name and column 1 the configuration name. Only leading
         ' spaces are removed, and trailing ones stay. Green marks a name that differs from the

@@ -73,15 +73,14 @@ Public Class DialogTests
             Raise(grid.EditingControl, "OnKeyPress", press)
             Assert.Equal(key <> "a"c, press.Handled)
         Next
+        grid.EditingControl.Text = "  A1-B "
         grid.EndEdit()
-
-        ' Mono raises CellValidated before it commits an edit; .NET raises it after, as here.
-        grid(2, 1).Value = "  A1-B "
-        Raise(grid, "OnCellValidated", New DataGridViewCellEventArgs(2, 1))
         Assert.Equal("A1-B ", grid(2, 1).Value)
         Assert.Equal(Color.Green, grid(2, 1).Style.ForeColor)
-        grid(2, 1).Value = " A1"
-        Raise(grid, "OnCellValidated", New DataGridViewCellEventArgs(2, 1))
+
+        grid.BeginEdit(True)
+        grid.EditingControl.Text = " A1"
+        grid.EndEdit()
         Assert.Equal(Color.Black, grid(2, 1).Style.ForeColor)
     End Sub
 
