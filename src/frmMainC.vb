@@ -301,7 +301,7 @@ Public Class frmMainC
                                 .Select(Function(r) r.Cells(2).Value.ToString)
 
         '分解元の部品ファイル名と同じファイル名は使用できない
-        If exportFileNames.Contains(Me.TopFileNameWithoutExtension) Then
+        If exportFileNames.Contains(Me.TopFileNameWithoutExtension, StringComparer.OrdinalIgnoreCase) Then
             Windows.Forms.MessageBox.Show("分解元の部品ファイル名と同じファイル名は使用できません。" & vbCrLf &
                                           "分解ファイル名を変更してください",
                                           "コンフィギュレーション分解ツール",
@@ -313,7 +313,7 @@ Public Class frmMainC
 
         '出力ファイル名が重複する場合は重複分が戻ってこない
         If exportFileNames IsNot Nothing Then
-            Dim findDupFileName As New HashSet(Of String)
+            Dim findDupFileName As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
             For Each fileName In exportFileNames
                 findDupFileName.Add(fileName)
             Next

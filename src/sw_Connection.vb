@@ -82,12 +82,12 @@ Module sw_Connection
             Else
                 Dim childConfig = config.GetChildren
                 If childConfig IsNot Nothing Then
-                    If Not confNestLevel.ContainsKey(confName) Then confNestLevel.Add(confName, confNestLevel(config.GetParent.Name) + 1)
+                    If Not confNestLevel.ContainsKey(confName) Then confNestLevel.Add(confName, NestLevel(config))
                     For Each child As Configuration In childConfig
-                        confNestLevel.Add(child.Name, confNestLevel(child.GetParent.Name) + 1)
+                        confNestLevel(child.Name) = NestLevel(child)
                     Next
                 Else
-                    If Not confNestLevel.ContainsKey(confName) Then confNestLevel.Add(confName, confNestLevel(config.GetParent.Name) + 1)
+                    If Not confNestLevel.ContainsKey(confName) Then confNestLevel.Add(confName, NestLevel(config))
                 End If
             End If
         Next
@@ -103,6 +103,13 @@ Module sw_Connection
         ' Lock blocks user changes to the model until UnLock is called.
         swModel.Lock()
     End Sub
+
+    ''' <summary>
+    ''' 親をたどった階層の深さ。名前の並びが親より先でも求まる
+    ''' </summary>
+    Private Function NestLevel(config As Configuration) As Integer
+        Return If(config.GetParent Is Nothing, 0, NestLevel(config.GetParent) + 1)
+    End Function
 
 #Region "タイプ変換"
     ''' <summary>

@@ -42,6 +42,14 @@ Public Class DialogTests
         Part.ConfigurationManager.AddConfiguration("A1-1-1-1", "", "", 0, "A1-1-1", "")
         Part.ConfigurationManager.AddConfiguration("A1-2", "", "", 0, "A1", "")
         Assert.Equal({"既定", "A1", "    A1-1", "        A1-1-1", "B1", "            A1-1-1-1", "    A1-2"}, Column(OpenDialog().dataGridViewConfigData, 1))
+        frmMainC.DefInstance.Dispose()
+
+        ' Derived configurations listed before their parents, in any order.
+        Dim mixed = Path.Combine(Folder, "mixed.sldprt")
+        File.WriteAllLines(mixed, {"configuration" & vbTab & "R", "configuration" & vbTab & "P" & vbTab & "R", "configuration" & vbTab & "C" & vbTab & "B",
+                                   "configuration" & vbTab & "B" & vbTab & "P", "configuration" & vbTab & "Y" & vbTab & "X", "configuration" & vbTab & "X" & vbTab & "R"})
+        App.OpenDoc6(mixed, 1, 1, "", 0, 0)
+        Assert.Equal({"R", "    P", "            C", "        B", "        Y", "    X"}, Column(OpenDialog().dataGridViewConfigData, 1))
     End Sub
 
     <Fact>
@@ -146,6 +154,7 @@ Public Class DialogTests
                               Return refusal()
                           End Function
         Assert.StartsWith(Caption & ": 分解元の部品ファイル名と同じファイル名は使用できません。", refusedName("sample"))
+        Assert.StartsWith(Caption & ": 分解元の部品ファイル名と同じファイル名は使用できません。", refusedName("Sample"))
         Assert.StartsWith(Caption & ": 同じ分解ファイル名が存在します。", refusedName("A1"))
         Assert.StartsWith(Caption & ": 分解ファイル名に禁則文字が含まれています。", refusedName("B@1"))
         Assert.StartsWith(Caption & ": 分解ファイル名は空欄にできません。", refusedName(""))
