@@ -145,7 +145,7 @@ Module TakeConfigApart
 
         Next
 
-        swModel.Save3(1, lngErrors, lngWarnings)
+        swModel.Save3(swSaveAsOptions_e.swSaveAsOptions_Silent, lngErrors, lngWarnings)
         swApplication.CloseDoc(swModel.GetTitle)
 
     End Sub
@@ -180,11 +180,11 @@ Module TakeConfigApart
 
         Select Case strType
             Case Is = "数字"
-                Return 3
+                Return swCustomInfoType_e.swCustomInfoNumber
             Case Is = "ﾃｷｽﾄ"
-                Return 30
+                Return swCustomInfoType_e.swCustomInfoText
             Case Is = "日付"
-                Return 64
+                Return swCustomInfoType_e.swCustomInfoDate
             Case Is = "有無"
                 Return swCustomInfoType_e.swCustomInfoYesOrNo
         End Select

@@ -537,7 +537,6 @@ Public Class frmMainC
                     Dim otherProperties = otherConfigData.Value
                     If otherProperties.Any(Function(prop) prop.FieldName = propertyName) Then
                         Dim foundIndex = otherConfigData.Value.FindIndex(Function(rowData) rowData.FieldName = propertyName)
-                        Dim currentData = otherConfigData.Value.Item(foundIndex)
                         ' The flag is written into the pooled object itself, which is what the
                         ' property grid is rebuilt from and what buttonExecute hands to
                         ' AddToUserProperty.
@@ -550,7 +549,6 @@ Public Class frmMainC
                     ' After No, or when no other configuration has the name, only the current
                     ' configuration changes.
                     Dim foundIndex = ConfigPropertyDic(currentConfigName).FindIndex(Function(rowData) rowData.FieldName = propertyName)
-                    Dim currentData = ConfigPropertyDic(currentConfigName).Item(foundIndex)
                     ConfigPropertyDic(currentConfigName).Item(foundIndex).ShouldMoveToUserProperty = bolShouldMoveToUserProperty
                 End If
 

@@ -55,7 +55,7 @@ Module sw_Connection
         swApplication.Visible = True
         Dim swModel As ModelDoc2 = swApplication.ActiveDoc
         Dim fName As String = swModel.GetTitle
-        Select Case CShort(swModel.GetType)
+        Select Case swModel.GetType
             Case swDocumentTypes_e.swDocPART
                 Replace(fName, ".sldprt", "")
                 Replace(fName, ".SLDPRT", "")
