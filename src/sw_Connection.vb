@@ -72,29 +72,10 @@ Module sw_Connection
         Dim allConfNames = swModel.GetConfigurationNames()
         Dim cc = swModel.GetConfigurationCount()
 
-        ' 各コンフィグレーションの深さ(階層の深さ)を把握する
-        Dim confNestLevel As New Dictionary(Of String, Integer)
         For Each confName As String In allConfNames
             Dim config As Configuration = swModel.GetConfigurationByName(confName)
-
-            If config.GetParent Is Nothing Then
-                confNestLevel.Add(confName, 0)
-            Else
-                Dim childConfig = config.GetChildren
-                If childConfig IsNot Nothing Then
-                    If Not confNestLevel.ContainsKey(confName) Then confNestLevel.Add(confName, NestLevel(config))
-                    For Each child As Configuration In childConfig
-                        confNestLevel(child.Name) = NestLevel(child)
-                    Next
-                Else
-                    If Not confNestLevel.ContainsKey(confName) Then confNestLevel.Add(confName, NestLevel(config))
-                End If
-            End If
-        Next
-
-        For Each confName As String In allConfNames
-            Dim config As Configuration = swModel.GetConfigurationByName(confName)
-            Dim level As Integer = confNestLevel.Item(confName)
+            ' 各コンフィグレーションの深さ(階層の深さ)を把握する
+            Dim level As Integer = NestLevel(config)
             ' Four spaces per level, so a level 2 configuration is shown after 8 spaces.
             Dim indent = StrDup(4 * level, " "c)
             ' The third column keeps the unpadded name, separate from the indented display text.

@@ -132,7 +132,7 @@ Namespace SolidWorks.Interop.sldworks
                 Dim f = (line & vbTab & vbTab & vbTab & vbTab).Split(ControlChars.Tab)
                 Select Case f(0)
                     Case "configuration"
-                        Dim config As New Configuration(doc, f(1)) With {.Comment = f(3), .Description = f(4)}
+                        Dim config As New Configuration(f(1)) With {.Comment = f(3), .Description = f(4)}
                         doc.Configurations.Add(config)
                         parentNames(config) = f(2)
                     Case "property"
@@ -270,7 +270,7 @@ Namespace SolidWorks.Interop.sldworks
         ''' <summary>The new configuration starts with the active one's properties and becomes active.</summary>
         Public Function AddConfiguration(Name As String, Comment As String, AlternateName As String, Options As Integer, ParentConfigName As String, Description As String) As Configuration
             If doc.GetConfigurationByName(Name) IsNot Nothing Then Return Nothing
-            Dim config As New Configuration(doc, Name) With {.Comment = Comment, .Description = Description, .Parent = doc.GetConfigurationByName(ParentConfigName)}
+            Dim config As New Configuration(Name) With {.Comment = Comment, .Description = Description, .Parent = doc.GetConfigurationByName(ParentConfigName)}
             If doc.ActiveConfiguration IsNot Nothing Then config.CustomPropertyManager.CopyFrom(doc.ActiveConfiguration.CustomPropertyManager)
             doc.Configurations.Add(config)
             doc.ActiveConfiguration = config
@@ -279,11 +279,9 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Public Class Configuration
-        Private ReadOnly doc As ModelDoc2
         Friend Parent As Configuration
 
-        Friend Sub New(doc As ModelDoc2, name As String)
-            Me.doc = doc
+        Friend Sub New(name As String)
             Me.Name = name
         End Sub
 
@@ -294,12 +292,6 @@ Namespace SolidWorks.Interop.sldworks
 
         Public Function GetParent() As Configuration
             Return Parent
-        End Function
-
-        ''' <summary>Nothing when no configuration derives from this one.</summary>
-        Public Function GetChildren() As Object
-            Dim children = doc.Configurations.Where(Function(c) c.Parent Is Me).ToArray()
-            Return If(children.Length = 0, Nothing, children)
         End Function
 
         Public Function IsDerived() As Boolean
